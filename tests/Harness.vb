@@ -57,6 +57,13 @@ Public Class Harness
         Return Start(PublicPath & ",http://vendor.example/download/Upinfo/Pwsinfo.txt," & CompanyName)
     End Function
 
+    'Starts PWS.exe and presses 檢查更新
+    Function CheckForUpdate(ByVal PublicPath As String, Optional ByVal CompanyName As String = "範例印刷") As Process
+        Dim PWS = Start(PublicPath, CompanyName)
+        Click("檢查更新")
+        Return PWS
+    End Function
+
     Function Requested(ByVal Name As String) As Boolean
         SyncLock Requests
             Return Requests.Contains("/download/Upinfo/" & Name)

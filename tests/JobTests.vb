@@ -48,10 +48,10 @@ Public Class JobTests
     <Fact>
     Sub NoNewVersionAsksNothing()
         Using H As New Harness(Harness.NewPrintWork)
-            H.Start(H.PublicFolder, "範例印刷")
-            Harness.Click("檢查更新")
+            H.CheckForUpdate(H.PublicFolder)
             Assert.True(Harness.WaitUntil(Function() H.Requested("Pwsinfo.txt")))
             Assert.Null(Harness.FindWindow("PWS", 5))
+            Assert.Null(Harness.FindWindow("訊息", 0))
             Assert.False(H.Requested("PrintWork.gz"))
         End Using
     End Sub
@@ -59,8 +59,7 @@ Public Class JobTests
     <Fact>
     Sub OutOfWarrantyCompanyIsRefused()
         Using H As New Harness(Harness.OldPrintWork)
-            Dim PWS = H.Start(H.PublicFolder, "過期印刷廠")
-            Harness.Click("檢查更新")
+            Dim PWS = H.CheckForUpdate(H.PublicFolder, "過期印刷廠")
             Assert.NotNull(Harness.FindWindow("訊息"))
             Assert.True(H.Requested("BlackName.tmp"))
             Harness.Click("OK")
@@ -72,8 +71,7 @@ Public Class JobTests
     <Fact>
     Sub UpdateIntoThePublicFolder()
         Using H As New Harness(Harness.OldPrintWork)
-            H.Start(H.PublicFolder, "範例印刷")
-            Harness.Click("檢查更新")
+            H.CheckForUpdate(H.PublicFolder)
             Harness.Click("Yes")
             Dim Copy = Path.Combine(H.PublicFolder, "PrintWork.exe")
             Assert.True(Harness.WaitUntil(Function() File.Exists(Copy) AndAlso File.ReadAllBytes(Copy).SequenceEqual(File.ReadAllBytes(Harness.NewPrintWork)) AndAlso
@@ -86,8 +84,7 @@ Public Class JobTests
         Using H As New Harness(Harness.OldPrintWork)
             File.Copy("/bin/sleep", Path.Combine(H.Folder, "PrintWork"))
             Dim Running = H.Run(Path.Combine(H.Folder, "PrintWork"), "60")
-            Dim PWS = H.Start(H.AppFolder & "\", "範例印刷")
-            Harness.Click("檢查更新")
+            Dim PWS = H.CheckForUpdate(H.AppFolder & "\")
             Harness.Click("Yes")
             Assert.NotNull(Harness.FindWindow("訊息"))
             Assert.False(Running.HasExited)
@@ -102,8 +99,7 @@ Public Class JobTests
     <Fact>
     Sub DeclineLeavesEverythingAsItWas()
         Using H As New Harness(Harness.OldPrintWork)
-            H.Start(H.PublicFolder, "範例印刷")
-            Harness.Click("檢查更新")
+            H.CheckForUpdate(H.PublicFolder)
             Harness.Click("No")
             Assert.NotNull(Harness.FindWindow("使用者放棄。"))
             Assert.False(H.Requested("PrintWork.gz"))
@@ -114,21 +110,18 @@ Public Class JobTests
     Sub ErrorPathsStopTheUpdate()
         Using H As New Harness(Harness.OldPrintWork)
             File.WriteAllText(Path.Combine(H.SiteFolder, "Pwsinfo.txt"), "PrintWork 1.1.0")
-            Dim PWS = H.Start(H.PublicFolder, "範例印刷")
-            Harness.Click("檢查更新")
+            Dim PWS = H.CheckForUpdate(H.PublicFolder)
             AnswerAndEnd(PWS, "PWS", True)
         End Using
         Using H As New Harness
-            H.Start(H.PublicFolder, "範例印刷")
-            Harness.Click("檢查更新")
+            H.CheckForUpdate(H.PublicFolder)
             Harness.Click("OK")
             Assert.Null(Harness.FindWindow("PWS", 3))
             Assert.False(H.Requested("PrintWork.gz"))
         End Using
         Using H As New Harness(Harness.OldPrintWork)
             File.WriteAllText(Path.Combine(H.SiteFolder, "PrintWork.gz"), "not gzip")
-            H.Start(H.PublicFolder, "範例印刷")
-            Harness.Click("檢查更新")
+            H.CheckForUpdate(H.PublicFolder)
             Harness.Click("Yes")
             Assert.True(Harness.WaitUntil(Function() H.Requested("PrintWork.gz")))
             Assert.False(Harness.WaitUntil(Function() Directory.GetFiles(H.PublicFolder).Length > 0, 5))
