@@ -59,11 +59,8 @@ Public Class JobTests
     <Fact>
     Sub OutOfWarrantyCompanyIsRefused()
         Using H As New Harness(Harness.OldPrintWork)
-            Dim PWS = H.CheckForUpdate(H.PublicFolder, "過期印刷廠")
-            Assert.NotNull(Harness.FindWindow("訊息"))
+            AnswerAndEnd(H.CheckForUpdate(H.PublicFolder, "過期印刷廠"), "訊息", True)
             Assert.True(H.Requested("BlackName.tmp"))
-            Harness.Click("OK")
-            Assert.True(PWS.WaitForExit(30000))
             Assert.False(H.Requested("Pwsinfo.txt"))
         End Using
     End Sub
