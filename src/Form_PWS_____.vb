@@ -145,6 +145,7 @@ Public Class Frm_PWS更新服務員
                             TempPath & DownLoadCompressFile, "", "", True, 100, True, FileIO.UICancelOption.ThrowException)
 
                         .Add("下載完成，正在解壓縮檔案，請稍候。")
+                        Timer1.Enabled = False
                         Show()
 
                         Cursor = Cursors.WaitCursor
@@ -258,6 +259,7 @@ Public Class Frm_PWS更新服務員
             Catch ex As Exception
                 Button2.Enabled = True
                 Label1.Text = "更新並未完成。"
+                Timer1.Enabled = False
                 Show()
                 MsgBox("例外狀況: " & Enterkey & ex.Message)
                 ListBox1.Items.Add("更新並未完成。")

@@ -68,11 +68,15 @@ Public Class JobTests
     <Fact>
     Sub UpdateIntoThePublicFolder()
         Using H As New Harness(Harness.OldPrintWork)
-            H.CheckForUpdate(H.PublicFolder)
+            Dim PWS = H.CheckForUpdate(H.PublicFolder)
             Harness.Click("Yes")
             Dim Copy = Path.Combine(H.PublicFolder, "PrintWork.exe")
             Assert.True(Harness.WaitUntil(Function() File.Exists(Copy) AndAlso File.ReadAllBytes(Copy).SequenceEqual(File.ReadAllBytes(Harness.NewPrintWork)) AndAlso
                                                      Directory.GetFiles(H.TempFolder).Length = 0))
+            'A download done within Timer1's 3 s leaves the window shown
+            Threading.Thread.Sleep(4000)
+            Harness.Click("關閉(&C)")
+            Assert.True(PWS.WaitForExit(30000))
         End Using
     End Sub
 
