@@ -306,6 +306,7 @@ Public Class Frm_PWS更新服務員
                             "請確認檔案名稱是否正確，以及您是否有讀取權限。" &
                             System.Environment.NewLine & System.Environment.NewLine &
                             "例外狀況：" & E.Message)
+            Throw
         End Try
     End Sub
 
@@ -411,9 +412,9 @@ Public Class Frm_PWS更新服務員
 
         Catch ex As Exception
             Message = ex.Message
+        Finally
+            System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
         End Try
-
-        System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
 
     End Function
 
