@@ -5,8 +5,8 @@ Public Class Frm_PWS更新服務員
 
     Dim DownloadUrl As String
     Dim destinationFileName As String
-    Dim VersionInfo1 As String = ""
-    Dim VersionInfo2 As String = ""
+    Dim CurrentVersionInfo As String = ""
+    Dim NewVersionInfo As String = ""
     Dim NewFileDownloadPath As String = ""
     Dim DownLoadCompressFile As String
     Dim PublicPath As String = ""
@@ -81,8 +81,8 @@ Public Class Frm_PWS更新服務員
         With ListBox1.Items
             Try
                 .Clear()
-                VersionInfo2 = ""
-                VersionInfo1 = ""
+                NewVersionInfo = ""
+                CurrentVersionInfo = ""
                 Application.DoEvents()
                 Dim myWebClient As WebClient
                 myWebClient = New WebClient()
@@ -112,8 +112,8 @@ Public Class Frm_PWS更新服務員
                 解析記錄檔()
 
                 DownLoadCompressFile = Path.GetFileNameWithoutExtension(NewFileDownloadPath)
-                VersionInfo1 = 取得應用程式版本號碼(ExeFilePathName)
-                If VersionInfo1 = "" Then
+                CurrentVersionInfo = 取得應用程式版本號碼(ExeFilePathName)
+                If CurrentVersionInfo = "" Then
                     Beep()
                     .Add("更新失敗，請連繫原廠。")
                     Exit Sub
@@ -122,10 +122,10 @@ Public Class Frm_PWS更新服務員
                 Dim NewVersion As Version = Nothing
                 Dim CurrentVersion As Version = Nothing
                 Dim HasNewVersion As Boolean
-                If Version.TryParse(VersionInfo2, NewVersion) AndAlso Version.TryParse(VersionInfo1, CurrentVersion) Then
+                If Version.TryParse(NewVersionInfo, NewVersion) AndAlso Version.TryParse(CurrentVersionInfo, CurrentVersion) Then
                     HasNewVersion = NewVersion > CurrentVersion
                 Else
-                    HasNewVersion = VersionInfo2 > VersionInfo1
+                    HasNewVersion = NewVersionInfo > CurrentVersionInfo
                 End If
 
                 If HasNewVersion Then
@@ -151,13 +151,13 @@ Public Class Frm_PWS更新服務員
                         Cursor = Cursors.WaitCursor
                         Application.DoEvents()
 
-                        Dim DSR1 = 解壓縮檔案(TempPath & DownLoadCompressFile, TempPath & "PrintWork.exe")
+                        Dim UnzipError = 解壓縮檔案(TempPath & DownLoadCompressFile, TempPath & "PrintWork.exe")
 
                         If System.IO.File.Exists(TempPath & DownLoadCompressFile) Then System.IO.File.Delete(TempPath & DownLoadCompressFile)
 
                         Cursor = Cursors.Default
 
-                        If DSR1 = "" Then
+                        If UnzipError = "" Then
                             .Add("解壓完成。")
                             NotifyIcon1.Text = "PWS 更新服務員"
                             ListBox1.SelectedIndex = .Count - 1
@@ -167,7 +167,7 @@ Public Class Frm_PWS更新服務員
                         Else
                             Beep()
                             Beep()
-                            .Add("更新檔解壓縮失敗" & Enterkey & DSR1 & Enterkey & "請重新下載或是連繫原廠。")
+                            .Add("更新檔解壓縮失敗" & Enterkey & UnzipError & Enterkey & "請重新下載或是連繫原廠。")
                             NotifyIcon1.Text = "PWS 更新服務員"
                             Show()
                         End If
@@ -282,7 +282,7 @@ Public Class Frm_PWS更新服務員
                     StrInputArray = Split(s, ",")
                     Try
                         ProgramName = StrInputArray(0).Trim
-                        VersionInfo2 = StrInputArray(1).Trim
+                        NewVersionInfo = StrInputArray(1).Trim
                         NewFileDownloadPath = StrInputArray(2).Trim
                     Catch ex As Exception
                         MsgBox("記錄檔內容錯誤。")
