@@ -76,7 +76,6 @@ Public Class Frm_PWS更新服務員
         下載更新()
     End Sub
     Sub 下載更新()
-        Dim IsEnable As Boolean = False
         Dim Errorstr As String = ""
         With ListBox1.Items
             Try
@@ -274,9 +273,7 @@ Public Class Frm_PWS更新服務員
         Try
             Using sr As StreamReader = File.OpenText(destinationFileName)
                 Dim s As String
-                Dim count As Integer
                 Dim StrInputArray() As String
-                count = 0
                 s = sr.ReadLine()
                 While (Not s Is Nothing)
                     StrInputArray = Split(s, ",")
@@ -291,7 +288,6 @@ Public Class Frm_PWS更新服務員
                     End Try
 
 
-                    count = count + 1
                     s = sr.ReadLine()
                 End While
 
@@ -400,7 +396,6 @@ Public Class Frm_PWS更新服務員
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
         Try
             Message = ""
-            Dim isConnect As Boolean = False
 
             Application.DoEvents()
 
